@@ -17,7 +17,7 @@ Public Class StandIns
     Public Sub New()
         AppDomain.CurrentDomain.SetData("APP_CONFIG_FILE", Path.Combine(AppContext.BaseDirectory, "tests.dll.config"))
         Dim info As New ProcessStartInfo("dotnet") With {.RedirectStandardOutput = True}
-        For Each arg In {Path.Combine(Root, "stubs", "SqlServer", "bin", Configuration, "net10.0", "SqlServer.dll"), "1433", "2525", Path.Combine(Folder, "data"), Path.Combine(Root, "001_bms", "sql", "BMS.sql")}
+        For Each arg In {Path.Combine(Root, "stubs", "SqlServer", "bin", Configuration, "net10.0", "SqlServer.dll"), "1433", "2525", Path.Combine(Folder, "data"), Path.Combine(Root, "001_bms", "sql", "BMS.sql"), Path.Combine(Root, "002_EDKB01DB2", "sql", "EDOKA.sql"), Path.Combine(Root, "stubs", "sample.sql")}
             info.ArgumentList.Add(arg)
         Next
         m_Server = Process.Start(info)
@@ -28,7 +28,36 @@ Public Class StandIns
                                                 End Sub
         m_Server.BeginOutputReadLine()
         Assert.True(WaitFor("ready"), "the stand-in did not start")
+        ' DB2 with its tables, without the sample rows: the tests make their own
+        Db2(File.ReadAllText(Path.Combine(Root, "stubs", "DB2", "DB2.sql")) & "DELETE FROM HOST; DELETE FROM ZV; DELETE FROM BL;")
     End Sub
+
+    Public Function Db2(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
+        Dim table As New DataTable
+        Using connection As New Microsoft.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(Folder, "data", "DB2.sqlite")), cmd = connection.CreateCommand()
+            connection.Open()
+            cmd.CommandText = sql
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            table.Load(cmd.ExecuteReader())
+        End Using
+        Return table
+    End Function
+
+    ' Runs EDKB01DB2 as its users do, in the test folder, and returns what it printed.
+    Public Function RunProgram(ByVal ParamArray args() As String) As String
+        Dim info As New ProcessStartInfo("dotnet") With {.WorkingDirectory = Folder, .RedirectStandardOutput = True}
+        info.ArgumentList.Add(Path.Combine(Root, "002_EDKB01DB2", "src", "bin", Configuration, "net10.0", "EDKB01DB2.dll"))
+        For Each arg In args
+            info.ArgumentList.Add(arg)
+        Next
+        Using program = Process.Start(info)
+            Dim output = program.StandardOutput.ReadToEndAsync()
+            If Not program.WaitForExit(120000) Then program.Kill(True)
+            Return output.Result
+        End Using
+    End Function
 
     ' Whether the stand-in has printed the text, such as a mail that it received.
     Public Function Printed(ByVal text As String) As Boolean

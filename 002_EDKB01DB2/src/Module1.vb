@@ -302,7 +302,7 @@ Module Module1
                 Get_ODBC(Verarbeitungstyp)
                 dataset1.Tables.Clear()
                 dataset1.Tables.Add(IData)
-                dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_hhmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
+                If IData.Rows.Count > 0 Then dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_hhmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
             End While
             liste = {110}
             FileSystem.FileClose(liste)

@@ -24,6 +24,7 @@ Public Class TdsResult
     Public Columns As List(Of TdsColumn)
     Public Rows As New List(Of Object())
     Public Count As Integer = -1
+    Public BrowseTable As Boolean
 End Class
 
 Public Class TdsSession
@@ -254,7 +255,9 @@ Public Class TdsSession
                 New TdsParameter With {.Name = "@body", .Value = create.Groups(4).Value}}, results)
             Return
         End If
-        ' statements end at a semicolon outside quotes
+        ' statements end at a semicolon outside quotes, and before the SET options that SqlClient
+        ' appends to a statement without one
+        sql = Regex.Replace(sql, "\s(SET\s+(FMTONLY|NO_BROWSETABLE)\s)", ";$1", RegexOptions.IgnoreCase)
         Dim start = 0
         Dim quoted = False
         For i = 0 To sql.Length
@@ -289,6 +292,7 @@ Public Class TdsSession
                     result.Count = reader.RecordsAffected
                 Else
                     Dim schema = reader.GetSchemaTable()
+                    result.BrowseTable = m_BrowseTable
                     While Not m_FmtOnly AndAlso reader.Read()
                         Dim values(reader.FieldCount - 1) As Object
                         reader.GetValues(values)
@@ -346,7 +350,7 @@ Public Class TdsSession
             WriteTypeInfo(m_W, column.Type)
             WriteBVarchar(m_W, column.Name)
         Next
-        If m_BrowseTable Then ' TABNAME and COLINFO, which SqlCommandBuilder reads
+        If result.BrowseTable Then ' TABNAME and COLINFO, which SqlCommandBuilder reads
             Dim tables = columns.Where(Function(c) c.BaseTable IsNot Nothing).Select(Function(c) c.BaseTable).Distinct().ToList()
             WriteToken(&HA4, Sub(t)
                                  For Each table In tables
