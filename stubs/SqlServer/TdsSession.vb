@@ -122,9 +122,7 @@ Public Class TdsSession
             RunBatch(Encoding.Unicode.GetString(message, headers, message.Length - headers), New List(Of TdsParameter), results)
             WriteResults(results, &HFD, False)
         Catch ex As Exception
-            WriteResults(results, &HFD, True)
-            WriteError(ex.Message)
-            WriteDone(&HFD, 2, 0)
+            WriteFailure(results, &HFD, &HFD, ex.Message)
         End Try
     End Sub
 
@@ -162,9 +160,7 @@ Public Class TdsSession
             Next
             WriteDone(&HFE, 0, 0)
         Catch ex As Exception
-            WriteResults(results, &HFF, True)
-            WriteError(ex.Message)
-            WriteDone(&HFE, 2, 0)
+            WriteFailure(results, &HFF, &HFE, ex.Message)
         End Try
     End Sub
 
@@ -432,7 +428,9 @@ Public Class TdsSession
                          End Sub)
     End Sub
 
-    Private Sub WriteError(ByVal message As String)
+    ' The results before the failure, then the error, which SqlClient throws as a SqlException.
+    Private Sub WriteFailure(ByVal results As List(Of TdsResult), ByVal resultToken As Byte, ByVal doneToken As Byte, ByVal message As String)
+        WriteResults(results, resultToken, True)
         Console.Error.WriteLine("SQL error: " & message)
         WriteToken(&HAA, Sub(t)
                              t.Write(50000)
@@ -443,6 +441,7 @@ Public Class TdsSession
                              WriteBVarchar(t, "")
                              t.Write(1)
                          End Sub)
+        WriteDone(doneToken, 2, 0)
     End Sub
 
     Private Sub WriteDone(ByVal token As Byte, ByVal status As Integer, ByVal count As Integer)
