@@ -10,7 +10,7 @@ CREATE TABLE Job (
     IsRunning BIT NOT NULL DEFAULT 0,
     LastRunStart DATETIME,
     LastRunEnde DATETIME,
-    Intervall INT NOT NULL DEFAULT 1440,
+    Intervall INT NOT NULL DEFAULT 1440, -- minutes
     NextExecDateTime DATETIME
 );
 CREATE TABLE Journal (
@@ -31,7 +31,7 @@ CREATE TABLE Notification (
     Email NVARCHAR(255) NOT NULL
 )
 GO
--- Intervall is in minutes. No row comes back where the program has no job.
+-- No row comes back where the program has no job.
 CREATE PROCEDURE CreateJournal @ProgrammId int, @JobTypId int AS
 INSERT INTO Journal (JobId, JobTypId, Erstellt)
     SELECT JobId, @JobTypId, datetime('now', 'localtime') FROM Job WHERE ProgrammId = @ProgrammId LIMIT 1;

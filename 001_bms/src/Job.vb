@@ -8,11 +8,8 @@ Namespace DataAccess
 Public Class Job
 
     Public Shared Sub SetJobLastRun(ByVal dsn As String, ByVal jobId As Integer, ByVal lastRun As Common.Common.LastRun)
-        If lastRun = Common.Common.LastRun.Start Then
-            Execute(dsn, "UPDATE Job SET LastRunStart = @Zeit WHERE JobId = @JobId", New SqlParameter("@Zeit", System.DateTime.Now), New SqlParameter("@JobId", jobId))
-        Else
-            Execute(dsn, "UPDATE Job SET LastRunEnde = @Zeit WHERE JobId = @JobId", New SqlParameter("@Zeit", System.DateTime.Now), New SqlParameter("@JobId", jobId))
-        End If
+        Dim column As String = If(lastRun = Common.Common.LastRun.Start, "LastRunStart", "LastRunEnde")
+        Execute(dsn, "UPDATE Job SET " & column & " = @Zeit WHERE JobId = @JobId", New SqlParameter("@Zeit", System.DateTime.Now), New SqlParameter("@JobId", jobId))
     End Sub
 
     Public Shared Sub SetIsRunning(ByVal dsn As String, ByVal programmId As Integer, ByVal isRunning As Boolean)
