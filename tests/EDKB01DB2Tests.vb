@@ -42,6 +42,18 @@ Public Class EDKB01DB2Tests
         Assert.True(SummaryMailed("HOST", 2, 2))
     End Sub
 
+    ' TF1 fails its insert (datetime starts in 1753), TF2 its mapping (no Creationdate).
+    <Fact>
+    Public Sub Host_RowFailingMappingOrInsert_MarkedNotLoaded_LaterRowsStillLoad()
+        m_StandIns.Db2("INSERT INTO HOST (udokid00, mailingid, Creationdate, valutadate, dmerst00) VALUES " &
+            "('TF1', 'TFM-1', '2026-11-01', '2026-11-01', '0001-01-01'), ('TF2', 'TFM-2', NULL, '2026-11-01', NULL), ('TF3', 'TFM-3', '2026-11-01', '2026-11-01', NULL)")
+
+        m_StandIns.RunProgram("HOST")
+
+        Assert.Equal({"TF3"}, StandIns.Query("EDOKA_HOST", "SELECT loadid FROM HOST_import WHERE loadid LIKE 'TF%'").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+        Assert.Equal({2L, 2L, 1L}, {"TF1", "TF2", "TF3"}.Select(Function(u) CLng(Status("HOST", u))))
+    End Sub
+
     <Fact>
     Public Sub Zv_StripsNevvgZeros_PadsNrpar_BetragInHundredths_ArchiveDateFromValutaWhereEmptyOr1970()
         m_StandIns.Db2("INSERT INTO ZV (udokid00, nrdoc00, nevvg00, nevvg01, NEVVG02, dmval00, BTBET00, NRPAR00, dmarc00) VALUES " &

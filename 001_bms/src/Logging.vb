@@ -27,6 +27,7 @@ Public Class Logging
             dtsGetJournal = New DataSet
 
             m_ProgrammId = programId
+            m_JobTyp = jobType
             m_Common = New Common.Common
             m_DbConnection = New SqlConnection(m_Common.DSN)
             m_DbConnection.Open()
@@ -61,7 +62,7 @@ Public Class Logging
             ' for each entry.
             m_DbConnection.Close()
         Catch ex As Exception
-            If (m_DbConnection.State = ConnectionState.Open) Then
+            If (Not m_DbConnection Is Nothing) AndAlso (m_DbConnection.State = ConnectionState.Open) Then
                 m_DbConnection.Close()
             End If
             Me.WriteEventLog(ex.Source, ex.Message, EventLogEntryType.Error)
@@ -77,7 +78,7 @@ Public Class Logging
             If journalEintragTyp = Common.Common.JournalEntryType.Fehler Then
                 dtsNotification = New DataSet
                 DataAccess.Job.GetNotifications(m_Common, m_ProgrammId, dtsNotification)
-                DataAccess.Job.SendNotification(m_Common, m_ProgrammId, dtsNotification, message, m_JobId, Common.Common.JobType.ScheduleJob)
+                DataAccess.Job.SendNotification(m_Common, m_ProgrammId, dtsNotification, message, m_JobId, m_JobTyp)
             End If
         Catch ex As Exception
             WriteEventLog(ex.Source, ex.Message, EventLogEntryType.Error)

@@ -114,7 +114,7 @@ Module Module1
 
 #If Not TestZV Then
         journale.Startlog(4)
-        MsgText = "EDKB01: Start" & args(1) & ": " & Now.ToString
+        MsgText = "EDKB01: Start" & If(args.Length > 1, args(1), "") & ": " & Now.ToString
         journale.InsertJournale(MsgText)
 
         Try
@@ -207,16 +207,16 @@ Module Module1
             While IData.Rows.Count > 0
                 For Each row In IData.Rows
                     zzread += 1
-                    If zz >= CDbl(My.MySettings.Default.MaxRows) Or ZZTotal >= CDbl(My.MySettings.Default.MaxRows) Then Exit While
-                    Select Case Verarbeitungstyp
-                        Case "HOST"
-                            Mapping_host(row)
-                        Case "ZV"
-                            Mapping_ZV(row)
-                        Case "BL"
-                            Mapping_BL(row)
-                    End Select
+                    If zz + ZZTotal >= CDbl(My.MySettings.Default.MaxRows) Then Exit While
                     Try
+                        Select Case Verarbeitungstyp
+                            Case "HOST"
+                                Mapping_host(row)
+                            Case "ZV"
+                                Mapping_ZV(row)
+                            Case "BL"
+                                Mapping_BL(row)
+                        End Select
                         Insert_rec(Odata)
                         zzupdate += 1
                         Try
@@ -230,7 +230,11 @@ Module Module1
                             End Try
                             ErrCnt += 1
                             WriteLog("Error Update ODBC" & MsgText & ": " & ex.Message, ApplicationPath() & "Error.txt")
-                            Update_rec(row, My.MySettings.Default.ProvStatus)
+                            Try
+                                Update_rec(row, My.MySettings.Default.ProvStatus)
+                            Catch
+                                Exit While
+                            End Try
                         End Try
                     Catch ex As Exception
                         Try
@@ -240,6 +244,8 @@ Module Module1
                         End Try
                         ErrCnt += 1
                         WriteLog("Error Insert SQL" & MsgText & ": " & ex.Message, ApplicationPath() & "Error.txt")
+                        Odata.RejectChanges()
+                        Update_rec(row, My.MySettings.Default.ProvStatus)
                     End Try
                     zz = zz + 1
                     If zz > 4999 Then
@@ -273,7 +279,7 @@ Module Module1
 
 
         Try
-            FileSystem.FileOpen(110, "d:\edoka\" & Now.ToString("yyyyMMdd_hhmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_NotFound.txt", OpenMode.Append)
+            FileSystem.FileOpen(110, "d:\edoka\" & Now.ToString("yyyyMMdd_HHmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_NotFound.txt", OpenMode.Append)
 
             odbcconn.ConnectionString = sConnectionstring_DB2
             odbcconn.Open()
@@ -282,7 +288,7 @@ Module Module1
             dataset1 = New DataSet
             dataset1.Tables.Clear()
             dataset1.Tables.Add(IData)
-            dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_hhmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
+            dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_HHmmssfff") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
             While IData.Rows.Count > 0
 
                 Select Case Verarbeitungstyp
@@ -302,7 +308,7 @@ Module Module1
                 Get_ODBC(Verarbeitungstyp)
                 dataset1.Tables.Clear()
                 dataset1.Tables.Add(IData)
-                If IData.Rows.Count > 0 Then dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_hhmmss") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
+                If IData.Rows.Count > 0 Then dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_HHmmssfff") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
             End While
             liste = {110}
             FileSystem.FileClose(liste)
@@ -333,7 +339,7 @@ Module Module1
             While IData.Rows.Count > 0
                 For Each row In IData.Rows
                     zzread += 1
-                    If zz >= CDbl(My.MySettings.Default.MaxRows) Or ZZTotal >= CDbl(My.MySettings.Default.MaxRows) Then Exit While
+                    If zz + ZZTotal >= CDbl(My.MySettings.Default.MaxRows) Then Exit While
                     If Check_Dokumentid_del(row) = True Then
                         If Delete_Dokument(row) = True Then
                             zzupdate = zzupdate + 1
@@ -806,6 +812,7 @@ Module Module1
                     cmd.ExecuteNonQuery()
             End Select
         End If
+        cmd.Dispose()
     End Sub
     Public Function Check_Dokumentid(ByVal r As DataRow) As Boolean
         Dim selectstatement As String
