@@ -74,7 +74,7 @@ Module Module1
             Delete_data = False
 
             If IsNothing(args(1)) = True Then
-                m_log.a("", 3)
+                m_log.Log("", 3)
                 m_log.ende()
 
             End If
@@ -82,7 +82,7 @@ Module Module1
             Select Case args(1)
                 Case "BL", "HOST", "ZV"
                 Case Else
-                    m_log.a("", 3)
+                    m_log.Log("", 3)
                     m_log.ende()
                     Return False
             End Select
@@ -97,14 +97,14 @@ Module Module1
                     Case "DEL"
                         Delete_data = True
                     Case Else
-                        m_log.a("", 3)
+                        m_log.Log("", 3)
                         m_log.ende()
                         Return False
                 End Select
             End If
             Return True
         Catch ex As Exception
-            m_log.a("", 3)
+            m_log.Log("", 3)
             m_log.ende()
             Return False
         End Try
@@ -187,10 +187,10 @@ Module Module1
         journale.InsertJournale(MsgText)
         journale.StopLog(4)
         If ErrCnt > 0 Then
-            m_log.a("EDKB01 " & args(1) & " fehlerhaft beendet", 3)
+            m_log.Log("EDKB01 " & args(1) & " fehlerhaft beendet", 3)
             m_log.ende()
         Else
-            m_log.a("EDKB01 beendet - Total Datensätze: " & ZZTotal.ToString, 1)
+            m_log.Log("EDKB01 beendet - Total Datensätze: " & ZZTotal.ToString, 1)
             m_log.ende()
             Sendmail(My.MySettings.Default.OKMail, 0)
         End If
@@ -260,12 +260,12 @@ Module Module1
             odbcconn.Close()
             sqlconn.Close()
             ZZTotal = ZZTotal + zz
-            m_log.a("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
+            m_log.Log("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
         Catch ex As Exception
 
             journale.InsertJournale("EDKB01 Verarbeiten Error: " & ex.Message)
 
-            m_log.a("EDKB01 Verarbeiten Error: " & ex.Message, 3)
+            m_log.Log("EDKB01 Verarbeiten Error: " & ex.Message, 3)
             ErrCnt += 1
         End Try
 
@@ -315,12 +315,12 @@ Module Module1
             odbcconn.Close()
             sqlconn.Close()
             ZZTotal = ZZTotal + zz
-            m_log.a("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
+            m_log.Log("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
         Catch ex As Exception
 
             journale.InsertJournale("EDKB01 Verarbeiten Error: " & ex.Message)
 
-            m_log.a("EDKB01 Verarbeiten Error: " & ex.Message, 3)
+            m_log.Log("EDKB01 Verarbeiten Error: " & ex.Message, 3)
             ErrCnt += 1
         End Try
 
@@ -368,12 +368,12 @@ Module Module1
             odbcconn.Close()
             sqlconn.Close()
             ZZTotal = ZZTotal + zz
-            m_log.a("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
+            m_log.Log("EDKB01 " & args(1) & " beendet - " & ZZTotal.ToString & " Datensätze verarbeitet", 0)
         Catch ex As Exception
 
             journale.InsertJournale("EDKB01 Verarbeiten Error: " & ex.Message)
 
-            m_log.a("EDKB01 Verarbeiten Error: " & ex.Message, 3)
+            m_log.Log("EDKB01 Verarbeiten Error: " & ex.Message, 3)
             ErrCnt += 1
         End Try
 
@@ -595,26 +595,26 @@ Module Module1
         End Try
     End Function
     Function Sendmail(ByVal email As String, ByVal msg As Integer) As Boolean
-        Dim mailuvm As String = ""
+        Dim body As String = ""
         Dim subject As String = ""
         Dim mailer As New Common.Common
         Select Case msg
             Case 0
                 subject = "EDKB01 " & args(1) & " - Return 0: Verarbeitung ordnungsgemäss durchgeführt - " & Format(Now, "yyyyMMddHHmmss")
-                mailuvm = "EDKB01 " & args(1) & vbCrLf & vbCrLf &
+                body = "EDKB01 " & args(1) & vbCrLf & vbCrLf &
                     "Datensätze OnDemand gelesen: " & zzread.ToString & vbCrLf &
                     "Datensätze Edoka    aktualisiert: " & zzupdate.ToString & vbCrLf &
                     "Datensätze OnDemand aktualisiert: " & zzupdateodbc.ToString & vbCrLf &
                     "Abzahl Fehler: " & ErrCnt.ToString
         End Select
-        m_log.a("Mail: " & subject, 1)
-        m_log.a("Mail: " & mailuvm, 1)
-        Console.WriteLine(mailuvm)
+        m_log.Log("Mail: " & subject, 1)
+        m_log.Log("Mail: " & body, 1)
+        Console.WriteLine(body)
         Try
-            mailer.SendMail(email, subject, mailuvm)
+            mailer.SendMail(email, subject, body)
             Return True
         Catch ex As Exception
-            m_log.a("EDKB01: ehler: Sendmail: " + ex.Message, 3)
+            m_log.Log("EDKB01: ehler: Sendmail: " + ex.Message, 3)
             Return False
         End Try
     End Function
@@ -644,7 +644,7 @@ Module Module1
             Return True
         Catch ex As Exception
             WriteLog("SQL-Connection: " & sqlconn.ConnectionString & ": " & ex.Message, ApplicationPath() & "Error.txt")
-            m_log.a("SQL-Connection: " & sqlconn.ConnectionString & ": " & ex.Message, 3)
+            m_log.Log("SQL-Connection: " & sqlconn.ConnectionString & ": " & ex.Message, 3)
             m_log.ende()
             Return False
         End Try
@@ -728,11 +728,11 @@ Module Module1
     End Sub
     Public Sub Update_rec(ByVal r As DataRow, ByVal status As Integer)
         Dim Statement As String
-        Dim Statement1 As String
+        Dim Mutationsdatum As String
         Dim cmd As OdbcCommand
         If My.MySettings.Default.UpdateStatus = "False" Then Exit Sub
-        Statement1 = Format(Now, "yyyy-MM-dd-HH.mm.ss")
-        Debugprint(Statement1)
+        Mutationsdatum = Format(Now, "yyyy-MM-dd-HH.mm.ss")
+        Debugprint(Mutationsdatum)
 
         If Delete_data = False Then
             Select Case Verarbeitungstyp
@@ -740,7 +740,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2HOSTUpdate
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     cmd = New OdbcCommand(Statement, odbcconn)
                     cmd.CommandType = CommandType.Text
@@ -751,7 +751,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2ZVUpdate
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     Debugprint(Statement)
                     cmd = New OdbcCommand(Statement, odbcconn)
@@ -764,7 +764,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2BLUpdate
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     Debugprint(Statement)
                     cmd = New OdbcCommand(Statement, odbcconn)
@@ -779,7 +779,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2HOSTUpdateDelete
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     cmd = New OdbcCommand(Statement, odbcconn)
                     cmd.CommandType = CommandType.Text
@@ -790,7 +790,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2ZVUpdateDelete
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     Debugprint(Statement)
                     cmd = New OdbcCommand(Statement, odbcconn)
@@ -803,7 +803,7 @@ Module Module1
                     Statement = My.MySettings.Default.DB2BLUpdateDelete
 
                     Statement = Statement.Replace("&NRSTATUS&", status.ToString)
-                    Statement = Statement.Replace("&DMMUTA00&", Statement1)
+                    Statement = Statement.Replace("&DMMUTA00&", Mutationsdatum)
                     Statement = Statement.Replace("&UDOKID&", r("udokid00"))
                     Debugprint(Statement)
                     cmd = New OdbcCommand(Statement, odbcconn)
@@ -954,7 +954,7 @@ Module Module1
 
     End Function
     Public Class log
-        Public Function a(ByVal msg As String, Optional ByVal type As Integer = 0)
+        Public Function Log(ByVal msg As String, Optional ByVal type As Integer = 0)
         End Function
         Public Function start()
         End Function
