@@ -62,8 +62,7 @@ Module Module1
         End Try
     End Sub
     Public Function ApplicationPath() As String
-        Dim str As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location)
-        Return str & "\"
+        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location) & "\"
     End Function
 
 
@@ -272,7 +271,6 @@ Module Module1
     End Sub
     Public Sub Verarbeiten_Update_Loadid()
 
-        Dim liste() As Integer
         Dim dataset1 As DataSet
         Dim odbccmd As OdbcCommand
         Dim src As String
@@ -310,8 +308,7 @@ Module Module1
                 dataset1.Tables.Add(IData)
                 If IData.Rows.Count > 0 Then dataset1.WriteXml("d:\edoka\" & Now.ToString("yyyyMMdd_HHmmssfff") & "_EDKB01DB2_" & Verarbeitungstyp & "_Unload.xml")
             End While
-            liste = {110}
-            FileSystem.FileClose(liste)
+            FileSystem.FileClose(110)
             odbcconn.Close()
             sqlconn.Close()
             ZZTotal = ZZTotal + zz
@@ -890,7 +887,6 @@ Module Module1
 
     Public Function Update_dokument(ByVal r As DataRow) As Boolean
         Dim src As String
-        Dim sqlcmd As New Data.SqlClient.SqlCommand
         Try
             Select Case Verarbeitungstyp
                 Case "HOST"
